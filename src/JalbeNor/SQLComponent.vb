@@ -348,16 +348,15 @@ Namespace JalbeNor
         '* PARAMETERS   :   strXMLFile - XML File
         '*                  strSourceFile - Text File
         '*                  strXSLFile - XSL File to be loaded
-        '* RETURNS: True if the XSL File is loaded
+        '* RETURNS: True if the text file is written
         '************************************************************************
         Function FuncReturnTXTFile(ByVal strXMLFile As String, ByVal strSourceFile As String, ByVal strXSLFile As String) As Boolean
             Try
                 xsltObj.Load(strXSLFile)
+                xsltObj.Transform(strXMLFile, strSourceFile, Nothing)
                 Return True
             Catch ex As Exception
                 Throw
-            Finally
-                xsltObj = Nothing
             End Try
         End Function
 
@@ -367,16 +366,15 @@ Namespace JalbeNor
         '* PARAMETERS   :   strXMLFile - XML File
         '*                  strHTMLFile - HTML File
         '*                  strXSLFile - XSL File to be loaded
-        '* RETURNS: True if the XSL File is loaded
+        '* RETURNS: True if the HTML file is written
         '************************************************************************
         Function FuncReturnHTMLFile(ByVal strXMLFile As String, ByVal strHTMLFile As String, ByVal strXSLFile As String) As Boolean
             Try
                 xsltObj.Load(strXSLFile)
+                xsltObj.Transform(strXMLFile, strHTMLFile, Nothing)
                 Return True
             Catch ex As Exception
                 Throw
-            Finally
-                xsltObj = Nothing
             End Try
         End Function
 
