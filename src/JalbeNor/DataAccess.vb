@@ -297,9 +297,9 @@ Namespace JalbeNor
         Public Function FuncGetRecordCount(ByRef dsObj As DataSet, ByRef cnObj As Object) As Integer
             Try
                 If p_UdtDAType = UdtDataAccessType.SQL Then
-                    Return SQLComp.FuncGetRecordCount(dsObj, cnObj)
+                    Return SQLComp.FuncGetRecordCount(dsObj)
                 ElseIf p_UdtDAType = UdtDataAccessType.OLE Then
-                    Return OleDBComp.FuncGetRecordCount(dsObj, cnObj)
+                    Return OleDBComp.FuncGetRecordCount(dsObj)
                 Else
                     Exit Function
                 End If
@@ -341,9 +341,9 @@ Namespace JalbeNor
 
             Try
                 If p_UdtDAType = UdtDataAccessType.SQL Then
-                    Return SQLComp.FuncGetRecordCount(drObj, cnObj)
+                    Return SQLComp.FuncGetRecordCount(drObj)
                 ElseIf p_UdtDAType = UdtDataAccessType.OLE Then
-                    Return OleDBComp.FuncGetRecordCount(drObj, cnObj)
+                    Return OleDBComp.FuncGetRecordCount(drObj)
                 Else
                     Exit Function
                 End If
@@ -404,9 +404,9 @@ Namespace JalbeNor
         Public Function FuncRecordExists(ByRef drObj As Object, ByRef cnObj As Object) As Boolean
             Try
                 If p_UdtDAType = UdtDataAccessType.SQL Then
-                    Return SQLComp.FuncRecordExists(drObj, cnObj)
+                    Return SQLComp.FuncRecordExists(drObj)
                 ElseIf p_UdtDAType = UdtDataAccessType.OLE Then
-                    Return OleDBComp.FuncRecordExists(drObj, cnObj)
+                    Return OleDBComp.FuncRecordExists(drObj)
                 Else
                     Exit Function
                 End If
@@ -462,9 +462,9 @@ Namespace JalbeNor
         Public Function FuncRecordExists(ByRef dsObj As DataSet, ByRef cnObj As Object) As Boolean
             Try
                 If p_UdtDAType = UdtDataAccessType.SQL Then
-                    Return SQLComp.FuncRecordExists(dsObj, cnObj)
+                    Return SQLComp.FuncRecordExists(dsObj)
                 ElseIf p_UdtDAType = UdtDataAccessType.OLE Then
-                    Return OleDBComp.FuncRecordExists(dsObj, cnObj)
+                    Return OleDBComp.FuncRecordExists(dsObj)
                 Else
                     Exit Function
                 End If

@@ -790,10 +790,20 @@ Namespace JalbeNor
         '*
         '* PARAMETERS   :   cnObj - Connection Object
         '*                  strIsoLevel - Isolation Level of the Transaction
-        '* RETURNS: Nothing
+        '* RETURNS: Transaction Object if Successfully begun
         '**************************************************************************************************'
         Function FuncBeginTrans(ByRef cnObj As SqlConnection, ByVal strIsoLevel As UdtIsolationLevel) As SqlTransaction
             Try
+                ' UdtIsolationLevel's own members; any other value is a System.Data.IsolationLevel,
+                ' as DataAccess passes it.
+                Select Case strIsoLevel
+                    Case UdtIsolationLevel.NeverBothersaboutthechange
+                        Return cnObj.BeginTransaction(IsolationLevel.ReadUncommitted)
+                    Case UdtIsolationLevel.ReadsCommittedDataOnly
+                        Return cnObj.BeginTransaction(IsolationLevel.ReadCommitted)
+                    Case Else
+                        Return cnObj.BeginTransaction(CType(strIsoLevel, IsolationLevel))
+                End Select
             Catch ex As Exception
                 Throw
             End Try
