@@ -748,9 +748,12 @@ Namespace JalbeNor
         Function FuncUpdXMLInDB(ByVal strSourceFile As String, ByRef cnObj As SqlConnection) As Boolean
             Try
                 objDS = New DataSet
-                cbSQL = New SqlCommandBuilder(daSQL)
                 objDS.ReadXml(strSourceFile)
-                daSQL.Update(objDS)
+                ' Accurate for single table updation: the file's first table, named as in the
+                ' database. The rows read from a plain XML file are new rows and are inserted.
+                daSQL = New SqlDataAdapter("SELECT * FROM [" & objDS.Tables(0).TableName & "]", cnObj)
+                cbSQL = New SqlCommandBuilder(daSQL)
+                daSQL.Update(objDS.Tables(0))
                 Return True
             Catch ex As Exception
                 Throw

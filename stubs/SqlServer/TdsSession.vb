@@ -335,7 +335,7 @@ Partial Public Class TdsSession
         w.Write(CUShort(n))
         For i As Integer = 0 To n - 1
             w.Write(0UI)
-            w.Write(CUShort(&H5 Or If(cols(i).IsAutoIncrement = True, &H10, 0)))
+            w.Write(CUShort(&H9 Or If(cols(i).IsAutoIncrement = True, &H10, 0)))
             Select Case Type.GetTypeCode(rdr.GetFieldType(i))
                 Case TypeCode.Boolean : kinds(i) = &H68 : lens(i) = 1
                 Case TypeCode.Byte : kinds(i) = &H26 : lens(i) = 1
