@@ -1,5 +1,6 @@
 Imports System.Data.SqlClient
 Imports JalbeNor.SELVEVIK.JalbeNor
+Imports Xunit
 
 ' Test helper: connections to the SQL Server stand-in that stubs/start.sh starts.
 Public Module Db
@@ -10,13 +11,24 @@ Public Module Db
         End Get
     End Property
 
-    ''' <summary>A DataAccess for propDBType and an open connection for it.</summary>
+    ''' <summary>A DataAccess for propDBType and an open connection for it (OLE: the SQLOLEDB provider).</summary>
     Public Function Open(ByVal udtType As DataAccess.UdtDataAccessType, ByRef cnObj As Object) As DataAccess
         Dim da As New DataAccess
         da.propDBType = udtType
-        cnObj = New SqlConnection
-        da.FuncOpenConnection(ConnString, cnObj)
+        If udtType = DataAccess.UdtDataAccessType.SQL Then
+            cnObj = New SqlConnection
+            Assert.True(da.FuncOpenConnection(ConnString, cnObj))
+        Else
+            cnObj = New OleDbConnection
+            Assert.True(da.FuncOpenConnection("Provider=SQLOLEDB;" & ConnString, cnObj))
+        End If
         Return da
+    End Function
+
+    ''' <summary>A data reader over strSql on the connection, of the connection's kind.</summary>
+    Public Function Reader(ByVal strSql As String, ByVal cnObj As Object) As Object
+        If TypeOf cnObj Is SqlConnection Then Return New SqlCommand(strSql, CType(cnObj, SqlConnection)).ExecuteReader()
+        Return New OleDbCommand(strSql, CType(cnObj, OleDbConnection)).ExecuteReader()
     End Function
 
     ''' <summary>Runs MariaDB SQL on a connection of its own.</summary>

@@ -3,7 +3,7 @@ Imports System.IO
 Imports Xunit
 Imports JalbeNor.SELVEVIK.JalbeNor
 
-' Stored procedures through DataAccess (propDBType SQL) and SQLComponent, against the stand-in.
+' Stored procedures through DataAccess (propDBType SQL and OLE) and SQLComponent, against the stand-in.
 Public Class StoredProcedureTests
 
     ''' <summary>A new table with procedures p_name_add (Id, Name, Amount), p_name_get (MinId) and p_name_all.</summary>
@@ -24,44 +24,44 @@ Public Class StoredProcedureTests
         Return col
     End Function
 
-    <Fact>
-    Public Sub GetParameters_ExecuteSP_SPRtnDS_WithValuesInDeclaredOrder()
+    <Theory, MemberData(NameOf(DataAccessTests.Types), MemberType:=GetType(DataAccessTests))>
+    Public Sub GetParameters_ExecuteSP_SPRtnDS_WithValuesInDeclaredOrder(ByVal udtType As DataAccess.UdtDataAccessType)
         Dim cn As Object = Nothing
-        Dim da As DataAccess = Open(DataAccess.UdtDataAccessType.SQL, cn)
-        Dim strTable As String = NewProcedures("sp")
-        Dim colNames As Collection = da.FuncGetParameters(cn, "p_sp_add")
+        Dim da As DataAccess = Open(udtType, cn)
+        Dim strTable As String = NewProcedures("sp" & udtType)
+        Dim colNames As Collection = da.FuncGetParameters(cn, "p_sp" & udtType & "_add")
         Assert.Equal({"@RETURN_VALUE", "@pId", "@pName", "@pAmount"}, colNames.Cast(Of String)().ToArray())
 
-        Assert.Equal(1, da.FuncExecuteSP(cn, "p_sp_add", Values(3, "gamma", 3.25D), DataAccess.UdtCnnType.Insertion))
-        Dim rdr As SqlDataReader = da.FuncExecuteSP(cn, "p_sp_get", Values(2), DataAccess.UdtCnnType.Seletion)
+        Assert.Equal(1, da.FuncExecuteSP(cn, "p_sp" & udtType & "_add", Values(3, "gamma", 3.25D), DataAccess.UdtCnnType.Insertion))
+        Dim rdr As Object = da.FuncExecuteSP(cn, "p_sp" & udtType & "_get", Values(2), DataAccess.UdtCnnType.Seletion)
         Assert.True(rdr.Read())
         Assert.Equal("beta", rdr("Name"))
         Assert.True(rdr.Read())
         rdr.Close()
         Assert.Equal(3.25D, CDec(da.FuncReturnDataTbl("SELECT Amount FROM " & strTable & " WHERE Id = 3", cn).Rows(0)(0)))
-        rdr = da.FuncExecuteSP(cn, "p_sp_all", DataAccess.UdtCnnType.Seletion)
+        rdr = da.FuncExecuteSP(cn, "p_sp" & udtType & "_all", DataAccess.UdtCnnType.Seletion)
         Assert.Equal(3, da.FuncGetRecordCount(CObj(rdr), cn))
 
-        Assert.Equal("gamma", da.FuncSPRtnDS(cn, "p_sp_get", Values(3)).Tables(0).Rows(0)("Name"))
-        Assert.Equal(3, da.FuncSPRtnDS(cn, "p_sp_all").Tables(0).Rows.Count)
+        Assert.Equal("gamma", da.FuncSPRtnDS(cn, "p_sp" & udtType & "_get", Values(3)).Tables(0).Rows(0)("Name"))
+        Assert.Equal(3, da.FuncSPRtnDS(cn, "p_sp" & udtType & "_all").Tables(0).Rows.Count)
     End Sub
 
-    <Fact>
-    Public Sub ExecuteSP_SPRtnDS_InTransaction_RolledBackInsertIsGone()
+    <Theory, MemberData(NameOf(DataAccessTests.Types), MemberType:=GetType(DataAccessTests))>
+    Public Sub ExecuteSP_SPRtnDS_InTransaction_RolledBackInsertIsGone(ByVal udtType As DataAccess.UdtDataAccessType)
         Dim cn As Object = Nothing
-        Dim da As DataAccess = Open(DataAccess.UdtDataAccessType.SQL, cn)
-        Dim strTable As String = NewProcedures("sptr")
+        Dim da As DataAccess = Open(udtType, cn)
+        Dim strTable As String = NewProcedures("sptr" & udtType)
         Dim tr As Object = da.FuncBeginTrans(cn)
-        Assert.Equal(1, da.FuncExecuteSP(cn, "p_sptr_add", Values(3, "gamma", DBNull.Value), DataAccess.UdtCnnType.Insertion, tr))
-        Dim rdr As SqlDataReader = da.FuncExecuteSP(cn, "p_sptr_get", Values(3), DataAccess.UdtCnnType.Seletion, tr)
+        Assert.Equal(1, da.FuncExecuteSP(cn, "p_sptr" & udtType & "_add", Values(3, "gamma", DBNull.Value), DataAccess.UdtCnnType.Insertion, tr))
+        Dim rdr As Object = da.FuncExecuteSP(cn, "p_sptr" & udtType & "_get", Values(3), DataAccess.UdtCnnType.Seletion, tr)
         Assert.True(rdr.Read())
         rdr.Close()
-        rdr = da.FuncExecuteSP(cn, "p_sptr_all", DataAccess.UdtCnnType.Seletion, tr)
+        rdr = da.FuncExecuteSP(cn, "p_sptr" & udtType & "_all", DataAccess.UdtCnnType.Seletion, tr)
         Assert.Equal(3, da.FuncGetRecordCount(CObj(rdr), cn))
-        Assert.Equal(1, da.FuncSPRtnDS(cn, "p_sptr_get", Values(3), tr).Tables(0).Rows.Count)
-        Assert.Equal(3, da.FuncSPRtnDS(cn, "p_sptr_all", tr).Tables(0).Rows.Count)
+        Assert.Equal(1, da.FuncSPRtnDS(cn, "p_sptr" & udtType & "_get", Values(3), tr).Tables(0).Rows.Count)
+        Assert.Equal(3, da.FuncSPRtnDS(cn, "p_sptr" & udtType & "_all", tr).Tables(0).Rows.Count)
         da.FuncRollBackTrans(tr)
-        Assert.Equal(2, da.FuncSPRtnDS(cn, "p_sptr_all").Tables(0).Rows.Count)
+        Assert.Equal(2, da.FuncSPRtnDS(cn, "p_sptr" & udtType & "_all").Tables(0).Rows.Count)
     End Sub
 
     <Fact>
@@ -80,11 +80,11 @@ Public Class StoredProcedureTests
         Assert.Equal("gamma", ds.Tables(0).Rows(0)("Name"))
     End Sub
 
-    <Fact>
-    Public Sub UpdXMLInDB_InsertsTheRowsOfTheFile()
+    <Theory, MemberData(NameOf(DataAccessTests.Types), MemberType:=GetType(DataAccessTests))>
+    Public Sub UpdXMLInDB_InsertsTheRowsOfTheFile(ByVal udtType As DataAccess.UdtDataAccessType)
         Dim cn As Object = Nothing
-        Dim da As DataAccess = Open(DataAccess.UdtDataAccessType.SQL, cn)
-        Dim strTable As String = NewTable("updxml")
+        Dim da As DataAccess = Open(udtType, cn)
+        Dim strTable As String = NewTable("updxml" & udtType)
         Dim dt As DataTable = da.FuncReturnDataTbl("SELECT Id + 10 AS Id, Name, Amount FROM " & strTable, cn)
         dt.TableName = strTable
         Dim strFile As String = Path.GetTempFileName()
@@ -95,6 +95,17 @@ Public Class StoredProcedureTests
         Assert.Equal(11, dtAll.Rows(2)("Id"))
         Assert.Equal(1.5D, CDec(dtAll.Rows(2)("Amount")))
         Assert.Equal(DBNull.Value, dtAll.Rows(3)("Amount"))
+    End Sub
+
+    <Fact>
+    Public Sub FillDataset_RecordsetRowsLandInTheNamedTable()
+        Dim cn As Object = Nothing
+        Dim da As DataAccess = Open(DataAccess.UdtDataAccessType.OLE, cn)
+        Dim rs As New ADODB.Recordset
+        rs.Open("SELECT Id, Name FROM " & NewTable("recordset") & " ORDER BY Id", "Provider=SQLOLEDB;" & ConnString)
+        Dim ds As DataSet = da.FuncFillDataset(rs, "Items")
+        Assert.Equal(2, ds.Tables("Items").Rows.Count)
+        Assert.Equal("beta", ds.Tables("Items").Rows(1)("Name"))
     End Sub
 
 End Class

@@ -646,7 +646,6 @@ Public Class OleDBComponent
 
         Try
             dsObj = New DataSet
-            cbOLE = New OleDbCommandBuilder(daOLE)
             Dim xmlRdr As New XmlTextReader(strSourceFile)
             xmlRdr.XmlResolver = Nothing    'Do not resolve external entities
             ' The inner Try closes the file even when ReadXml throws, before the exception reaches
@@ -656,7 +655,10 @@ Public Class OleDBComponent
             Finally
                 xmlRdr.Close()
             End Try
-            daOLE.Update(dsObj)    'Now write the new data into database
+            ' As its SQL twin: the file's first table, selected on cnObj under its own name.
+            daOLE = New OleDbDataAdapter(New OleDbCommand("SELECT * FROM [" & dsObj.Tables(0).TableName & "]", cnObj))
+            cbOLE = New OleDbCommandBuilder(daOLE)
+            daOLE.Update(dsObj.Tables(0))    'Now write the new data into database
             Return (True)
         Catch ex As Exception
             Throw

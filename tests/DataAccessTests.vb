@@ -4,20 +4,26 @@ Imports Xunit
 Imports JalbeNor.SELVEVIK.JalbeNor
 Imports TTErrorHandler = JalbeNor.SELVEVIK.TTErrorHandler
 
-' DataAccess with propDBType SQL against the SQL Server stand-in.
-Public Class SqlServerTests
+' DataAccess with propDBType SQL and OLE (the OLE DB stand-in) against the SQL Server stand-in.
+Public Class DataAccessTests
 
     Private Shared Function Count(ByVal strTable As String) As Integer
         Dim cn As Object = Nothing
         Return Open(DataAccess.UdtDataAccessType.SQL, cn).FuncGetRecordCount("SELECT * FROM " & strTable, cn)
     End Function
 
-    <Fact>
-    Public Sub OpenConnection_ReturnDatasetDataTblDataColl_AlsoInTransaction()
+    Public Shared ReadOnly Property Types As TheoryData(Of DataAccess.UdtDataAccessType)
+        Get
+            Return New TheoryData(Of DataAccess.UdtDataAccessType) From {DataAccess.UdtDataAccessType.SQL, DataAccess.UdtDataAccessType.OLE}
+        End Get
+    End Property
+
+    <Theory, MemberData(NameOf(Types))>
+    Public Sub OpenConnection_ReturnDatasetDataTblDataColl_AlsoInTransaction(ByVal udtType As DataAccess.UdtDataAccessType)
         Dim cn As Object = Nothing
-        Dim da As DataAccess = Open(DataAccess.UdtDataAccessType.SQL, cn)
-        Assert.Equal(ConnectionState.Open, CType(cn, SqlConnection).State)
-        Dim strTable As String = NewTable("read")
+        Dim da As DataAccess = Open(udtType, cn)
+        Assert.Equal(ConnectionState.Open, cn.State)
+        Dim strTable As String = NewTable("read" & udtType)
         Dim strQry As String = "SELECT Id, Name, Amount FROM " & strTable & " ORDER BY Id"
         Dim ds As DataSet = da.FuncReturnDataset(strQry, cn)
         Assert.Equal(2, ds.Tables(0).Rows.Count)
@@ -38,22 +44,22 @@ Public Class SqlServerTests
         Assert.Equal(2, Count(strTable))
     End Sub
 
-    <Fact>
-    Public Sub ReturnXMLFile_WritesTheRows()
+    <Theory, MemberData(NameOf(Types))>
+    Public Sub ReturnXMLFile_WritesTheRows(ByVal udtType As DataAccess.UdtDataAccessType)
         Dim cn As Object = Nothing
-        Dim da As DataAccess = Open(DataAccess.UdtDataAccessType.SQL, cn)
+        Dim da As DataAccess = Open(udtType, cn)
         Dim strFile As String = Path.GetTempFileName()
-        Assert.True(da.FuncReturnXMLFile("SELECT Id, Name FROM " & NewTable("xml") & " ORDER BY Id", cn, strFile))
+        Assert.True(da.FuncReturnXMLFile("SELECT Id, Name FROM " & NewTable("xml" & udtType) & " ORDER BY Id", cn, strFile))
         Dim ds As DataSet = da.FuncFillDataset(strFile)
         Assert.Equal(2, ds.Tables(0).Rows.Count)
         Assert.Equal("beta", ds.Tables(0).Rows(1)("Name"))
     End Sub
 
-    <Fact>
-    Public Sub GetRecordCountAndRecordExists_EveryOverload()
+    <Theory, MemberData(NameOf(Types))>
+    Public Sub GetRecordCountAndRecordExists_EveryOverload(ByVal udtType As DataAccess.UdtDataAccessType)
         Dim cn As Object = Nothing
-        Dim da As DataAccess = Open(DataAccess.UdtDataAccessType.SQL, cn)
-        Dim strTable As String = NewTable("count")
+        Dim da As DataAccess = Open(udtType, cn)
+        Dim strTable As String = NewTable("count" & udtType)
         Dim strAll As String = "SELECT * FROM " & strTable
         Dim strNone As String = strAll & " WHERE Id = 0"
         Assert.Equal(2, da.FuncAffectedRowCnt("UPDATE " & strTable & " SET Amount = 2", cn))
@@ -64,7 +70,7 @@ Public Class SqlServerTests
         Assert.Null(ds)
         Assert.Equal(2, da.FuncGetRecordCount(da.FuncReturnDataset(strAll, cn), cn))
         Assert.Equal(2, da.FuncGetRecordCount(da.FuncReturnDataTbl(strAll, cn)))
-        Dim rdr As Object = New SqlCommand(strAll, cn).ExecuteReader()
+        Dim rdr As Object = Reader(strAll, cn)
         Assert.Equal(2, da.FuncGetRecordCount(rdr, cn))
         Assert.Null(rdr)
         Assert.Equal(2, da.FuncGetRecordCount(strAll, cn))
@@ -76,9 +82,9 @@ Public Class SqlServerTests
         Assert.True(da.FuncRecordExists(da.FuncReturnDataset(strAll, cn), cn))
         Assert.False(da.FuncRecordExists(da.FuncReturnDataset(strNone, cn), cn))
         Assert.True(da.FuncRecordExists(da.FuncReturnDataTbl(strAll, cn)))
-        rdr = New SqlCommand(strNone, cn).ExecuteReader()
+        rdr = Reader(strNone, cn)
         Assert.False(da.FuncRecordExists(rdr, cn))
-        rdr = New SqlCommand(strAll, cn).ExecuteReader()
+        rdr = Reader(strAll, cn)
         Assert.True(da.FuncRecordExists(rdr, cn))
         Assert.True(da.FuncRecordExists(strAll, cn))
         Assert.False(da.FuncRecordExists(strNone, cn))
@@ -91,11 +97,11 @@ Public Class SqlServerTests
         Assert.Equal(2, da.FuncGetRecordCount(strAll, cn))
     End Sub
 
-    <Fact>
-    Public Sub Transactions_CommitKeeps_RollbackUndoes_SavepointKeepsEarlierWork()
+    <Theory, MemberData(NameOf(Types))>
+    Public Sub Transactions_CommitKeeps_RollbackUndoes_SavepointKeepsEarlierWork(ByVal udtType As DataAccess.UdtDataAccessType)
         Dim cn As Object = Nothing
-        Dim da As DataAccess = Open(DataAccess.UdtDataAccessType.SQL, cn)
-        Dim strTable As String = NewTable("trans")
+        Dim da As DataAccess = Open(udtType, cn)
+        Dim strTable As String = NewTable("trans" & udtType)
         Dim tr As Object = da.FuncBeginTrans(cn)
         da.FuncAffectedRowCnt("INSERT INTO " & strTable & " VALUES (3, 'c', NULL)", cn, tr)
         da.FuncCommitTrans(tr)
@@ -107,31 +113,31 @@ Public Class SqlServerTests
         da.FuncRollBackTrans(tr)
         Assert.Equal(3, Count(strTable))
 
+        ' With a savepoint name SQL keeps the work before it; OLE ignores the name and rolls back all.
         tr = da.FuncBeginTrans(cn)
         da.FuncAffectedRowCnt("INSERT INTO " & strTable & " VALUES (5, 'e', NULL)", cn, tr)
-        CType(tr, SqlTransaction).Save("before_f")
+        If udtType = DataAccess.UdtDataAccessType.SQL Then CType(tr, SqlTransaction).Save("before_f")
         da.FuncAffectedRowCnt("INSERT INTO " & strTable & " VALUES (6, 'f', NULL)", cn, tr)
         Dim trSaved As Object = tr
         da.FuncRollBackTrans(tr, "before_f")
-        da.FuncCommitTrans(trSaved)
-        Assert.Equal(4, Count(strTable))
-        Assert.True(da.FuncRecordExists("SELECT * FROM " & strTable & " WHERE Id = 5", cn))
+        If udtType = DataAccess.UdtDataAccessType.SQL Then da.FuncCommitTrans(trSaved)
+        Assert.Equal(If(udtType = DataAccess.UdtDataAccessType.SQL, 4, 3), Count(strTable))
+        Assert.False(da.FuncRecordExists("SELECT * FROM " & strTable & " WHERE Id = 6", cn))
     End Sub
 
-    <Fact>
-    Public Sub BeginTrans_IsolationLevel_ReadUncommittedSeesOtherWork()
+    <Theory, MemberData(NameOf(Types))>
+    Public Sub BeginTrans_IsolationLevel_ReadUncommittedSeesOtherWork(ByVal udtType As DataAccess.UdtDataAccessType)
         Dim cnWriter As Object = Nothing
         Dim cnReader As Object = Nothing
-        Dim daWriter As DataAccess = Open(DataAccess.UdtDataAccessType.SQL, cnWriter)
-        Dim daReader As DataAccess = Open(DataAccess.UdtDataAccessType.SQL, cnReader)
-        Dim strTable As String = NewTable("iso")
+        Dim daWriter As DataAccess = Open(udtType, cnWriter)
+        Dim daReader As DataAccess = Open(udtType, cnReader)
+        Dim strTable As String = NewTable("iso" & udtType)
         Dim trWriter As Object = daWriter.FuncBeginTrans(cnWriter)
         daWriter.FuncAffectedRowCnt("INSERT INTO " & strTable & " VALUES (3, 'c', NULL)", cnWriter, trWriter)
         Dim trReader As Object = daReader.FuncBeginTrans(cnReader, IsolationLevel.ReadCommitted)
         Assert.Equal(2, daReader.FuncGetRecordCount("SELECT * FROM " & strTable, cnReader, trReader))
         daReader.FuncCommitTrans(trReader)
         trReader = daReader.FuncBeginTrans(cnReader, IsolationLevel.ReadUncommitted)
-        Assert.Equal(IsolationLevel.ReadUncommitted, CType(trReader, SqlTransaction).IsolationLevel)
         Assert.Equal(3, daReader.FuncGetRecordCount("SELECT * FROM " & strTable, cnReader, trReader))
         daReader.FuncCommitTrans(trReader)
         daWriter.FuncRollBackTrans(trWriter)
