@@ -124,7 +124,7 @@ Public Class DAComCon
                 Thread.SetData(Thread.GetNamedDataSlot(LblSts), 0)
                 Thread.SetData(Thread.GetNamedDataSlot(ConSts), 0)
             ElseIf p_UdtDAType = UdtDataAccessType.OLE Then
-                ObjOLECon = New OleDbConnection(ConStr)
+                ObjOLECon = New OleDbConnection(strConString)
                 ObjOLECon.Open()
                 Thread.SetData(Thread.GetNamedDataSlot(LblCon), ObjOLECon)
                 Thread.SetData(Thread.GetNamedDataSlot(LblSts), 0)
@@ -180,8 +180,8 @@ Public Class DAComCon
             If IsClosed(ConSts) Then
                 Return True
             Else
-                ObjCon = Thread.GetData(Thread.GetNamedDataSlot(LblCon))
-                ObjCon.Close()
+                ' The stored SqlConnection or OleDbConnection, as propDBType made it.
+                Thread.GetData(Thread.GetNamedDataSlot(LblCon)).Close()
                 ' The transaction slot is freed only while the status is still "1". After a commit
                 ' or rollback the status is 0, so this step is skipped.
                 If IsTransaction(LblSts) Then
