@@ -144,6 +144,19 @@ Public Class DataAccessTests
     End Sub
 
     <Fact>
+    Public Sub SQLComponent_BeginTrans_UdtIsolationLevelMembers()
+        Dim cn As Object = Nothing
+        Open(DataAccess.UdtDataAccessType.SQL, cn)
+        Dim comp As New SQLComponent
+        Dim tr As SqlTransaction = comp.FuncBeginTrans(cn, SQLComponent.UdtIsolationLevel.NeverBothersaboutthechange)
+        Assert.Equal(IsolationLevel.ReadUncommitted, tr.IsolationLevel)
+        comp.FuncRollBackTrans(tr)
+        tr = comp.FuncBeginTrans(cn, SQLComponent.UdtIsolationLevel.ReadsCommittedDataOnly)
+        Assert.Equal(IsolationLevel.ReadCommitted, tr.IsolationLevel)
+        comp.FuncCommitTrans(tr)
+    End Sub
+
+    <Fact>
     Public Sub SqlException_ADONETErrors_DuplicateKeyMissingTableRaisedError()
         Dim cn As Object = Nothing
         Dim da As DataAccess = Open(DataAccess.UdtDataAccessType.SQL, cn)
