@@ -336,7 +336,9 @@ Partial Public Class TdsSession
         For i As Integer = 0 To n - 1
             w.Write(0UI)
             w.Write(CUShort(&H9 Or If(cols(i).IsAutoIncrement = True, &H10, 0)))
-            Select Case Type.GetTypeCode(rdr.GetFieldType(i))
+            ' MariaDB's BIT comes as an unsigned number; it goes out as SQL Server's bit.
+            Dim typ As Type = If(String.Equals(rdr.GetDataTypeName(i), "BIT", StringComparison.OrdinalIgnoreCase), GetType(Boolean), rdr.GetFieldType(i))
+            Select Case Type.GetTypeCode(typ)
                 Case TypeCode.Boolean : kinds(i) = &H68 : lens(i) = 1
                 Case TypeCode.Byte : kinds(i) = &H26 : lens(i) = 1
                 Case TypeCode.SByte, TypeCode.Int16 : kinds(i) = &H26 : lens(i) = 2
@@ -347,7 +349,7 @@ Partial Public Class TdsSession
                 Case TypeCode.DateTime : kinds(i) = &H6F : lens(i) = 8
                 Case TypeCode.Decimal, TypeCode.UInt64 : kinds(i) = &H6A : lens(i) = 17
                     If cols(i).NumericScale.HasValue AndAlso cols(i).NumericScale.Value <= 28 Then scales(i) = cols(i).NumericScale.Value
-                Case Else : kinds(i) = CByte(If(rdr.GetFieldType(i) Is GetType(Byte()), &HA5, &HE7))
+                Case Else : kinds(i) = CByte(If(typ Is GetType(Byte()), &HA5, &HE7))
             End Select
             w.Write(kinds(i))
             Select Case kinds(i)
