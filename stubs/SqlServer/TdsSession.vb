@@ -34,7 +34,7 @@ Partial Public Class TdsSession
                 msOut = New MemoryStream
                 w = New BinaryWriter(msOut, Encoding.Unicode)
                 ' A pooled connection handed out again asks for a reset: end what it left open.
-                If (bytStatus And &H18) <> 0 AndAlso db IsNot Nothing Then Execute("ROLLBACK", Nothing)
+                If (bytStatus And &H18) <> 0 AndAlso db IsNot Nothing Then Execute("ROLLBACK")
                 Dim blnOpen As Boolean = True
                 Select Case bytType
                     Case &H12 : PreLogin()
@@ -232,23 +232,23 @@ Partial Public Class TdsSession
             Select Case intRequest
                 Case 5 ' begin, at the requested isolation level
                     Dim strLevel As String = {"", "READ UNCOMMITTED", "READ COMMITTED", "REPEATABLE READ", "SERIALIZABLE", "REPEATABLE READ"}(p(intPos))
-                    If strLevel <> "" Then Execute("SET TRANSACTION ISOLATION LEVEL " & strLevel, Nothing)
-                    Execute("START TRANSACTION", Nothing)
+                    If strLevel <> "" Then Execute("SET TRANSACTION ISOLATION LEVEL " & strLevel)
+                    Execute("START TRANSACTION")
                     lngTransaction += 1
                     EnvChange(8, BitConverter.GetBytes(lngTransaction), New Byte() {})
                 Case 7 ' commit
-                    Execute("COMMIT", Nothing)
+                    Execute("COMMIT")
                     EnvChange(9, New Byte() {}, descriptor)
                 Case 8 ' rollback, or rollback to a savepoint when a name is given
                     Dim strName As String = Encoding.Unicode.GetString(p, intPos + 1, p(intPos))
                     If strName = "" Then
-                        Execute("ROLLBACK", Nothing)
+                        Execute("ROLLBACK")
                         EnvChange(10, New Byte() {}, descriptor)
                     Else
-                        Execute("ROLLBACK TO SAVEPOINT " & Quote(strName), Nothing)
+                        Execute("ROLLBACK TO SAVEPOINT " & Quote(strName))
                     End If
                 Case 9 ' save
-                    Execute("SAVEPOINT " & Quote(Encoding.Unicode.GetString(p, intPos + 1, p(intPos))), Nothing)
+                    Execute("SAVEPOINT " & Quote(Encoding.Unicode.GetString(p, intPos + 1, p(intPos))))
             End Select
             Done(&HFD, 0, 0, 0)
         Catch ex As MySqlException
@@ -261,9 +261,8 @@ Partial Public Class TdsSession
         Return "`" & strName.Replace("`", "``") & "`"
     End Function
 
-    Private Sub Execute(ByVal strSql As String, ByVal colParams As List(Of MySqlParameter))
+    Private Sub Execute(ByVal strSql As String)
         Using cmd As New MySqlCommand(strSql, db)
-            If colParams IsNot Nothing Then cmd.Parameters.AddRange(colParams.ToArray())
             cmd.ExecuteNonQuery()
         End Using
     End Sub

@@ -128,12 +128,6 @@ Public Class OleDbDataReader
         rdrSql.Close()
     End Sub
 
-    Public ReadOnly Property FieldCount As Integer
-        Get
-            Return rdrSql.FieldCount
-        End Get
-    End Property
-
     Default Public ReadOnly Property Item(ByVal ordinal As Integer) As Object
         Get
             Return rdrSql(ordinal)
