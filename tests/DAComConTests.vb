@@ -40,4 +40,42 @@ Public Class DAComConTests
         Assert.True(dac.FuncCloseConnection(strId))
     End Sub
 
+    ''' <summary>A DAComCon of udtType whose new caller ID strId holds an open connection.</summary>
+    Private Shared Function WithConnection(ByVal udtType As DataAccess.UdtDataAccessType, ByRef strId As String) As DAComCon
+        Dim dac As New DAComCon
+        dac.propDBType = CType(udtType, DAComCon.UdtDataAccessType)
+        Dim cn As Object = Nothing
+        Open(udtType, cn)
+        strId = "sp_" & udtType & "_" & Guid.NewGuid().ToString("N")
+        Thread.SetData(Thread.GetNamedDataSlot(strId & "_Con"), cn)
+        Return dac
+    End Function
+
+    <Fact>
+    Public Sub ExecuteSPAndSPRtnDS_WithoutTransaction_BindByName()
+        Dim strId As String = Nothing
+        Dim dac As DAComCon = WithConnection(DataAccess.UdtDataAccessType.SQL, strId)
+        Dim strTable As String = StoredProcedureTests.NewProcedures("dacname")
+        Assert.Equal(1, dac.FuncExecuteSP(strId, "p_dacname_add", Values("@pName", "@pId", "@pAmount"), Values("gamma", 3, 1D), DAComCon.UdtCnnType.Insertion))
+        dac.FuncSPRtnDS(strId, "p_dacname_add", Values("@pAmount", "@pName", "@pId"), Values(2D, "delta", 4))
+        Dim dt As DataTable = dac.FuncQryRtnDS(strId, "SELECT Name FROM " & strTable & " WHERE Id > 2 ORDER BY Id").Tables(0)
+        Assert.Equal({"gamma", "delta"}, dt.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Name"))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub OLE_ExecuteSPReturnsTheRowCount_SPRtnDSRunsInTheTransaction()
+        Dim strId As String = Nothing
+        Dim dac As DAComCon = WithConnection(DataAccess.UdtDataAccessType.OLE, strId)
+        Dim strTable As String = StoredProcedureTests.NewProcedures("dacole")
+        Dim colNames As Collection = Values("@pId", "@pName", "@pAmount")
+        Assert.Equal(1, dac.FuncParamExecuteSP(strId, "p_dacole_add", colNames, Values(3, "c", 1D), DAComCon.UdtCnnType.Insertion))
+        Assert.Equal(1, dac.FuncExecuteSP(strId, "p_dacole_add", colNames, Values(4, "d", 1D), DAComCon.UdtCnnType.Insertion))
+        Assert.True(dac.FuncBeginTransaction(strId, DAComCon.UdtTransactionLevel.WithChanges))
+        Assert.Equal(1, dac.FuncParamExecuteSP(strId, "p_dacole_add", colNames, Values(5, "e", 1D), DAComCon.UdtCnnType.Insertion))
+        Assert.Equal(1, dac.FuncExecuteSP(strId, "p_dacole_add", colNames, Values(6, "f", 1D), DAComCon.UdtCnnType.Insertion))
+        Assert.Equal(4, dac.FuncSPRtnDS(strId, "p_dacole_get", Values(3)).Tables(0).Rows.Count)
+        Assert.True(dac.FuncRollbackTransaction(strId))
+        Assert.Equal(4, dac.FuncQryRtnDS(strId, "SELECT * FROM " & strTable).Tables(0).Rows.Count)
+    End Sub
+
 End Class

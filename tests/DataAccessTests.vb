@@ -93,8 +93,14 @@ Public Class DataAccessTests
         da.FuncAffectedRowCnt("DELETE FROM " & strTable, cn, tr)
         Assert.Equal(0, da.FuncGetRecordCount(strAll, cn, tr))
         Assert.False(da.FuncRecordExists(strAll, cn, tr))
+        ' A failing query reaches the caller as the database's own error.
+        Dim strMissing As String = "SELECT * FROM t_no_such_table"
+        Assert.Throws(Of SqlException)(Function() da.FuncGetRecordCount(strMissing, cn, tr))
+        Assert.Throws(Of SqlException)(Function() da.FuncRecordExists(strMissing, cn, tr))
         da.FuncRollBackTrans(tr)
         Assert.Equal(2, da.FuncGetRecordCount(strAll, cn))
+        Assert.Throws(Of SqlException)(Function() da.FuncGetRecordCount(strMissing, cn))
+        Assert.Throws(Of SqlException)(Function() da.FuncRecordExists(strMissing, cn))
     End Sub
 
     <Theory, MemberData(NameOf(Types))>

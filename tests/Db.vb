@@ -25,6 +25,15 @@ Public Module Db
         Return da
     End Function
 
+    ''' <summary>A Collection of the items, in order.</summary>
+    Public Function Values(ParamArray items As Object()) As Collection
+        Dim col As New Collection
+        For Each item As Object In items
+            col.Add(item)
+        Next
+        Return col
+    End Function
+
     ''' <summary>A data reader over strSql on the connection, of the connection's kind.</summary>
     Public Function Reader(ByVal strSql As String, ByVal cnObj As Object) As Object
         If TypeOf cnObj Is SqlConnection Then Return New SqlCommand(strSql, CType(cnObj, SqlConnection)).ExecuteReader()

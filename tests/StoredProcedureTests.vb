@@ -16,14 +16,6 @@ Public Class StoredProcedureTests
         Return strTable
     End Function
 
-    Private Shared Function Values(ParamArray items As Object()) As Collection
-        Dim col As New Collection
-        For Each item As Object In items
-            col.Add(item)
-        Next
-        Return col
-    End Function
-
     <Theory, MemberData(NameOf(DataAccessTests.Types), MemberType:=GetType(DataAccessTests))>
     Public Sub GetParameters_ExecuteSP_SPRtnDS_WithValuesInDeclaredOrder(ByVal udtType As DataAccess.UdtDataAccessType)
         Dim cn As Object = Nothing

@@ -22,6 +22,11 @@ Public Class XmlFileTests
         ds.Tables.Add(NewTable())
         Assert.True(da.FuncUpdInXMLFile(ds, strFile))
         Assert.Null(ds)
+        ' The component itself leaves the caller's DataSet in place.
+        ds = New DataSet("Items")
+        ds.Tables.Add(NewTable())
+        Assert.True(New OleDBComponent().FuncUpdInXMLFile(ds, strFile))
+        Assert.NotNull(ds)
         Dim dsRead As DataSet = da.FuncFillDataset(strFile)
         Assert.Equal(2, dsRead.Tables("Item").Rows.Count)
         Assert.Equal("beta", dsRead.Tables("Item").Rows(1)("Name"))

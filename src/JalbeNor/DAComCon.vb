@@ -392,11 +392,10 @@ Public Class DAComCon
                 ObjOLECon = Thread.GetData(Thread.GetNamedDataSlot(LblCon))
                 If IsTransaction(LblSts) Then
                     ObjOLETrn = Thread.GetData(Thread.GetNamedDataSlot(LblTrn))
-                    ' The OLE DB path drops ColParamName and always passes Seletion, whatever
-                    ' CmdType is.
-                    Return OleDBComp.FuncExecuteSP(ObjOLECon, DBProc, colParamVal, OleDBComponent.UdtCnnType.Seletion, ObjOLETrn)
+                    ' The OLE DB path drops ColParamName: values go by position.
+                    Return OleDBComp.FuncExecuteSP(ObjOLECon, DBProc, colParamVal, CmdType, ObjOLETrn)
                 Else
-                    Return OleDBComp.FuncExecuteSP(ObjOLECon, DBProc, colParamVal, OleDBComponent.UdtCnnType.Seletion)
+                    Return OleDBComp.FuncExecuteSP(ObjOLECon, DBProc, colParamVal, CmdType)
                 End If
             End If
         Catch Ex As Exception
@@ -445,15 +444,15 @@ Public Class DAComCon
                     ObjTrn = Thread.GetData(Thread.GetNamedDataSlot(LblTrn))
                     Return SQLComp.FuncExecuteSP(ObjCon, DBProc, ColParamName, colParamVal, CmdType, ObjTrn)
                 Else
-                    Return SQLComp.FuncExecuteSP(ObjCon, DBProc, colParamVal, CmdType)
+                    Return SQLComp.FuncExecuteSP(ObjCon, DBProc, ColParamName, colParamVal, CmdType)
                 End If
             ElseIf p_UdtDAType = UdtDataAccessType.OLE Then
                 ObjOLECon = Thread.GetData(Thread.GetNamedDataSlot(LblCon))
                 If IsTransaction(LblSts) Then
                     ObjOLETrn = Thread.GetData(Thread.GetNamedDataSlot(LblTrn))
-                    Return OleDBComp.FuncExecuteSP(ObjOLECon, DBProc, colParamVal, OleDBComponent.UdtCnnType.Seletion, ObjOLETrn)
+                    Return OleDBComp.FuncExecuteSP(ObjOLECon, DBProc, colParamVal, CmdType, ObjOLETrn)
                 Else
-                    Return OleDBComp.FuncExecuteSP(ObjOLECon, DBProc, colParamVal, OleDBComponent.UdtCnnType.Seletion)
+                    Return OleDBComp.FuncExecuteSP(ObjOLECon, DBProc, colParamVal, CmdType)
                 End If
             End If
         Catch Ex As Exception
@@ -501,7 +500,7 @@ Public Class DAComCon
                     ObjTrn = Thread.GetData(Thread.GetNamedDataSlot(LblTrn))
                     Return SQLComp.FuncSPRtnDS(ObjCon, DBProc, colParamName, colParamVal, ObjTrn)
                 Else
-                    Return SQLComp.FuncSPRtnDS(ObjCon, DBProc, colParamVal)
+                    Return SQLComp.FuncSPRtnDS(ObjCon, DBProc, colParamName, colParamVal)
                 End If
             ElseIf p_UdtDAType = UdtDataAccessType.OLE Then
                 ObjOLECon = Thread.GetData(Thread.GetNamedDataSlot(LblCon))
@@ -548,8 +547,7 @@ Public Class DAComCon
         End Try
     End Function
     ''' <summary>
-    ''' Unlike the other overloads, this one never checks the status slot and never passes a
-    ''' transaction.
+    ''' Values go by position, within the caller's open transaction if there is one.
     ''' </summary>
     Public Function FuncSPRtnDS(pstrUniqueID As String, ByVal DBProc As String, ByVal ColParamVal As Collection) As DataSet
         Try
@@ -559,9 +557,17 @@ Public Class DAComCon
 
             If p_UdtDAType = UdtDataAccessType.SQL Then
                 ObjCon = Thread.GetData(Thread.GetNamedDataSlot(LblCon))
+                If IsTransaction(LblSts) Then
+                    ObjTrn = Thread.GetData(Thread.GetNamedDataSlot(LblTrn))
+                    Return SQLComp.FuncSPRtnDS(ObjCon, DBProc, ColParamVal, ObjTrn)
+                End If
                 Return SQLComp.FuncSPRtnDS(ObjCon, DBProc, ColParamVal)
             ElseIf p_UdtDAType = UdtDataAccessType.OLE Then
                 ObjOLECon = Thread.GetData(Thread.GetNamedDataSlot(LblCon))
+                If IsTransaction(LblSts) Then
+                    ObjOLETrn = Thread.GetData(Thread.GetNamedDataSlot(LblTrn))
+                    Return OleDBComp.FuncSPRtnDS(ObjOLECon, DBProc, ColParamVal, ObjOLETrn)
+                End If
                 Return OleDBComp.FuncSPRtnDS(ObjOLECon, DBProc, ColParamVal)
             End If
         Catch Ex As Exception

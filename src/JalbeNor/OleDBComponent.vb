@@ -609,7 +609,7 @@ Public Class OleDBComponent
         Catch ex As Exception
             Throw
         Finally
-            dsObj = Nothing    'Destroy the objects
+            Me.dsObj = Nothing    'Destroy the objects
         End Try
     End Function
 

@@ -518,7 +518,7 @@ Namespace JalbeNor
                 cmdSQL = Nothing
                 ' Closing the reader frees cnObj for the next command. Finally runs after the
                 ' return value is fixed, so the count is unaffected.
-                drSQL.Close()
+                If Not drSQL Is Nothing Then drSQL.Close()
                 drSQL = Nothing
             End Try
         End Function
@@ -545,7 +545,7 @@ Namespace JalbeNor
                 Throw
             Finally
                 cmdSQL = Nothing
-                drSQL.Close()
+                If Not drSQL Is Nothing Then drSQL.Close()
                 drSQL = Nothing
             End Try
         End Function
@@ -656,7 +656,7 @@ Namespace JalbeNor
                 Throw
             Finally
                 cmdSQL = Nothing
-                drSQL.Close()
+                If Not drSQL Is Nothing Then drSQL.Close()
                 drSQL = Nothing
             End Try
         End Function
@@ -684,7 +684,7 @@ Namespace JalbeNor
                 Throw
             Finally
                 cmdSQL = Nothing
-                drSQL.Close()
+                If Not drSQL Is Nothing Then drSQL.Close()
                 drSQL = Nothing
             End Try
         End Function

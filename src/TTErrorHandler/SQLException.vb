@@ -49,7 +49,7 @@ Namespace TTErrorHandler
                         Case 17
                             rtnSTR = rtnSTR & "SQL Server does not exist. Enter a valid SQL Server Name." & Chr(13)
                         Case 207
-                            rtnSTR = "Invalid Table Name" & Chr(13)
+                            rtnSTR = "Invalid Column Name" & Chr(13)
                         Case 208
                             rtnSTR = "Invalid Table Name" & Chr(13)
                         Case 18456
