@@ -29,12 +29,9 @@ Public Class DAComConTests
 
     <Theory, MemberData(NameOf(DataAccessTests.Types), MemberType:=GetType(DataAccessTests))>
     Public Sub CloseConnection_ClosesTheStoredConnection_ThenReturnsTrue(ByVal udtType As DataAccess.UdtDataAccessType)
-        Dim dac As New DAComCon
-        dac.propDBType = CType(udtType, DAComCon.UdtDataAccessType)
-        Dim cn As Object = Nothing
-        Open(udtType, cn)
-        Dim strId As String = "close_" & udtType & "_" & Guid.NewGuid().ToString("N")
-        Thread.SetData(Thread.GetNamedDataSlot(strId & "_Con"), cn)
+        Dim strId As String = Nothing
+        Dim dac As DAComCon = WithConnection(udtType, strId)
+        Dim cn As Object = Thread.GetData(Thread.GetNamedDataSlot(strId & "_Con"))
         Assert.True(dac.FuncCloseConnection(strId))
         Assert.Equal(ConnectionState.Closed, cn.State)
         Assert.True(dac.FuncCloseConnection(strId))
@@ -46,7 +43,7 @@ Public Class DAComConTests
         dac.propDBType = CType(udtType, DAComCon.UdtDataAccessType)
         Dim cn As Object = Nothing
         Open(udtType, cn)
-        strId = "sp_" & udtType & "_" & Guid.NewGuid().ToString("N")
+        strId = "dac_" & udtType & "_" & Guid.NewGuid().ToString("N")
         Thread.SetData(Thread.GetNamedDataSlot(strId & "_Con"), cn)
         Return dac
     End Function
