@@ -36,6 +36,11 @@ Public Class XmlFileTests
         dsRead = da.FuncFillDataset(strFile)
         Assert.Equal("1", dsRead.Tables("Item").Rows(0)("Id"))
         Assert.Equal("alpha", dsRead.Tables("Item").Rows(0)("Name"))
+        ' The OLE path writes a table that sits in no DataSet just the same.
+        da.propDBType = DataAccess.UdtDataAccessType.OLE
+        File.Delete(strFile)
+        Assert.True(da.FuncUpdInXMLFile(NewTable(), strFile))
+        Assert.Equal("beta", da.FuncFillDataset(strFile).Tables("Item").Rows(1)("Name"))
     End Sub
 
     <Fact>

@@ -623,10 +623,10 @@ Public Class OleDBComponent
         '</remarks>
 
         Try
-            ' dtObj must belong to a DataSet, as tables from FuncReturnDataTbl do; a standalone
-            ' table has no DataSet and throws. WriteXml writes every table of that DataSet, not
-            ' only dtObj.
-            dsObj = dtObj.DataSet
+            ' A copy of dtObj goes into a new DataSet, as in SQLComponent, so a table that sits in
+            ' no DataSet is written too, and only dtObj is written.
+            dsObj = New DataSet
+            dsObj.Tables.Add(dtObj.Copy())
             dsObj.WriteXml(strSourceFile)    'Write the new data into xml file
             Return (True)
         Catch ex As Exception
