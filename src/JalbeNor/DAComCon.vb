@@ -98,14 +98,10 @@ Public Class DAComCon
     ''' uses the same ID.
     ''' </summary>
     Public Function FuncCreateConnection(ByVal pstrUniqueID As String, ByVal pstrCnPurpose As String) As Boolean
-        Dim ConStr As String
         Dim strConString As String
         Try
-            Dim strOpSysAdminId As String
-            Dim strOpSysAdminPwd As String
             Dim strAppRole As String
             Dim strAppRolePwd As String
-            ConStr = ""
             LblCon = pstrUniqueID + "_Con"
             LblTrn = pstrUniqueID + "_Trn"
             LblSts = pstrUniqueID + "_Sts"
@@ -522,7 +518,7 @@ Public Class DAComCon
     ''' </summary>
     Function IsTransaction(ByVal Label As String) As Boolean
         Try
-            If Trim(UCase(Thread.GetData(Thread.GetNamedDataSlot(Label)))) = Trim(UCase("1")) Then
+            If Trim(UCase(Thread.GetData(Thread.GetNamedDataSlot(Label)))) = "1" Then
                 Return True
             Else
                 Return False
@@ -537,7 +533,7 @@ Public Class DAComCon
     ''' </summary>
     Function IsClosed(ByVal Label As String) As Boolean
         Try
-            If Trim(UCase(Thread.GetData(Thread.GetNamedDataSlot(Label)))) = Trim(UCase("1")) Then
+            If Trim(UCase(Thread.GetData(Thread.GetNamedDataSlot(Label)))) = "1" Then
                 Return True
             Else
                 Return False
@@ -584,8 +580,6 @@ Public Class DAComCon
         Dim objCS As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         Dim ObjCUI As CultureInfo = System.Threading.Thread.CurrentThread.CurrentUICulture
 
-        Dim strList As String
-        Dim objRead As StreamReader
         Dim strResourceFile As String
         Try
             ' An unknown culture name throws here, outside the inner Try, so the error reaches the
