@@ -913,7 +913,7 @@ Namespace JalbeNor
                     ' Every name, @RETURN_VALUE included, is stored as both value and key, so
                     ' callers can test for a parameter by name. Collection keys ignore case. The
                     ' loop starts at 0 here, so nothing is skipped.
-                    varParam.Add(cmdSQL.Parameters.Item(intCnt).ParameterName, CStr(cmdSQL.Parameters.Item(intCnt).ParameterName))
+                    varParam.Add(cmdSQL.Parameters.Item(intCnt).ParameterName, cmdSQL.Parameters.Item(intCnt).ParameterName)
                 Next
 
                 Return varParam
