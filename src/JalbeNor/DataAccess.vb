@@ -836,11 +836,9 @@ Namespace JalbeNor
 #Region "Stored Procedures Returing DataSet"
 
         ''' <summary>
-        ''' Runs DBProc with colParamVal and returns its results as a DataSet. A bare Throw rethrows
-        ''' the original exception, not the local ex.
+        ''' Runs DBProc with colParamVal and returns its results as a DataSet.
         ''' </summary>
         Public Function FuncSPRtnDS(ByRef cnObj As Object, ByVal DBProc As String, ByRef colParamVal As Collection) As DataSet
-            Dim ex As Exception
             Try
                 If p_UdtDAType = UdtDataAccessType.SQL Then
                     Return SQLComp.FuncSPRtnDS(cnObj, DBProc, colParamVal)
@@ -849,7 +847,7 @@ Namespace JalbeNor
                 Else
                     Exit Function
                 End If
-            Catch ex
+            Catch
                 Throw
             Finally
             End Try
@@ -857,7 +855,6 @@ Namespace JalbeNor
         End Function
 
         Public Function FuncSPRtnDS(ByRef cnObj As Object, ByVal DBProc As String, ByRef colParamVal As Collection, ByRef objTrans As Object) As DataSet
-            Dim ex As Exception
             Try
                 If p_UdtDAType = UdtDataAccessType.SQL Then
                     Return SQLComp.FuncSPRtnDS(cnObj, DBProc, colParamVal, objTrans)
@@ -866,7 +863,7 @@ Namespace JalbeNor
                 Else
                     Exit Function
                 End If
-            Catch ex
+            Catch
                 Throw
             Finally
             End Try
@@ -877,7 +874,6 @@ Namespace JalbeNor
         ''' Overload with no parameters; returns Nothing when the provider type is unknown.
         ''' </summary>
         Public Function FuncSPRtnDS(ByRef cnObj As Object, ByVal DBProc As String) As DataSet
-            Dim ex As Exception
             Try
                 If p_UdtDAType = UdtDataAccessType.SQL Then
                     Return SQLComp.FuncSPRtnDS(cnObj, DBProc)
@@ -886,14 +882,13 @@ Namespace JalbeNor
                 Else
                     Exit Function
                 End If
-            Catch ex
+            Catch
                 Throw
             Finally
             End Try
 
         End Function
         Public Function FuncSPRtnDS(ByRef cnObj As Object, ByVal DBProc As String, ByRef objTrans As Object) As DataSet
-            Dim ex As Exception
             Try
                 If p_UdtDAType = UdtDataAccessType.SQL Then
                     Return SQLComp.FuncSPRtnDS(cnObj, DBProc, objTrans)
@@ -902,7 +897,7 @@ Namespace JalbeNor
                 Else
                     Exit Function
                 End If
-            Catch ex
+            Catch
                 Throw
             Finally
             End Try
